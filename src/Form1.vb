@@ -10,10 +10,12 @@ Public Class Form1
     ''' <param name="sExtension">拡張子</param>
     Public Sub SplitPDF(ByVal sParentName As String, ByVal sFileName As String, ByVal sExtension As String)
 
+        Dim reader As iTextSharp.text.pdf.PdfReader = Nothing
+        Dim output As System.IO.FileStream = Nothing
         Try
             '元のPDF
             Dim pdfFileName = sParentName & "\" & sFileName & sExtension
-            Dim reader As New iTextSharp.text.pdf.PdfReader(pdfFileName)
+            reader = New iTextSharp.text.pdf.PdfReader(pdfFileName)
             Dim cb As iTextSharp.text.pdf.PdfContentByte
             Dim doc As iTextSharp.text.Document
             Dim page As iTextSharp.text.pdf.PdfImportedPage
@@ -37,7 +39,8 @@ Public Class Form1
                 End If
                 ' FileMode.Create overwrites an old file; page 3 of C:\a\report.pdf becomes
                 ' C:\a\report\report_3.pdf.
-                Dim wr As PdfWriter = iTextSharp.text.pdf.PdfWriter.GetInstance(doc, New System.IO.FileStream(OutputFolder & "\" & sFileName & "_" & pages & sExtension, System.IO.FileMode.Create))
+                output = New System.IO.FileStream(OutputFolder & "\" & sFileName & "_" & pages & sExtension, System.IO.FileMode.Create)
+                Dim wr As PdfWriter = iTextSharp.text.pdf.PdfWriter.GetInstance(doc, output)
                 doc.Open()
                 cb = wr.DirectContent
                 doc.SetPageSize(reader.GetPageSizeWithRotation(1))
@@ -63,11 +66,15 @@ Public Class Form1
                     cb.AddTemplate(page, 0, 1.0F, -1.0F, 0, pageWidth, 0)
                 End If
                 doc.Close()
+                output.Close()
             Next
         Catch ex As Exception
             ' An error ends the remaining pages of this file only; the caller goes on with the
             ' next file.
             MsgBox(ex.Source & vbCrLf & ex.Message)
+        Finally
+            If output IsNot Nothing Then output.Close()
+            If reader IsNot Nothing Then reader.Close()
         End Try
     End Sub
 
