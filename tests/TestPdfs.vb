@@ -12,14 +12,16 @@ Module TestPdfs
     Function MakePdf(folder As String, name As String, ParamArray sizes As Rectangle()) As String
         Dim pdf = Path.Combine(folder, name & ".pdf")
         Dim doc As New Document()
-        PdfWriter.GetInstance(doc, New FileStream(pdf, FileMode.Create))
-        doc.Open()
-        For Each size In sizes
-            doc.SetPageSize(size)
-            doc.NewPage()
-            doc.Add(New Paragraph(name))
-        Next
-        doc.Close()
+        Using output As New FileStream(pdf, FileMode.Create)
+            PdfWriter.GetInstance(doc, output)
+            doc.Open()
+            For Each size In sizes
+                doc.SetPageSize(size)
+                doc.NewPage()
+                doc.Add(New Paragraph(name))
+            Next
+            doc.Close()
+        End Using
         Return pdf
     End Function
 
