@@ -19,7 +19,6 @@ Public Class Form1
             Dim cb As iTextSharp.text.pdf.PdfContentByte
             Dim doc As iTextSharp.text.Document
             Dim page As iTextSharp.text.pdf.PdfImportedPage
-            Dim pCount As Integer = 1
             Dim pAll As Integer = reader.NumberOfPages
 
             '1ページは不可
@@ -28,7 +27,7 @@ Public Class Form1
                 Return
             End If
 
-            For pages As Integer = pCount To pAll
+            For pages As Integer = 1 To pAll
                 Dim rotation As Integer
                 Dim pageWidth As Integer
                 Dim pageHeight As Integer
